@@ -28,6 +28,7 @@ Public Class Form1
         LoopFlag = False
         Me.Close()
         Application.Exit()
+        End
     End Sub
   
     Sub Restart()
@@ -41,6 +42,7 @@ Public Class Form1
         System.Diagnostics.Process.Start("\windows\Tpwr.exe", "")
         Me.Close()
         Application.Exit()
+        End
     End Sub
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button2.Click

@@ -156,7 +156,7 @@ Module Module1
 
         If Dimenable = 1 Then
             regKey = Registry.LocalMachine.OpenSubKey("software\norvora\backlight")
-            BatteryBacklightLevel = regKey.GetValue("BatteryBacklightLevel", 10)
+            BatteryBacklightLevel = regKey.GetValue("batterybacklightlevel", 10)
             regKey.Close()
             regKey = Registry.CurrentUser.OpenSubKey("controlpanel\backlight", True)
             regKey.SetValue("batterybacklightlevel", BatteryBacklightLevel)
@@ -294,7 +294,7 @@ Module Module1
     End Sub
   
     Private Sub KeepAliveTimerHandler4(ByVal state As Object)
-        If powermode = "low" Then Exit Sub
+        If powermode <> "high" Then Exit Sub
         Dim sProcess As Process = System.Diagnostics.Process.Start(program, "0 0")
     End Sub
 

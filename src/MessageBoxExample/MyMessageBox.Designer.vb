@@ -98,7 +98,7 @@ Partial Class MyMessageBox
         'ProgressBar1
         '
         Me.ProgressBar1.Location = New System.Drawing.Point(35, 26)
-        Me.ProgressBar1.Minimum = 10
+        Me.ProgressBar1.Minimum = 0
         Me.ProgressBar1.Name = "ProgressBar1"
         Me.ProgressBar1.Size = New System.Drawing.Size(134, 19)
         Me.ProgressBar1.Value = 10
@@ -157,6 +157,7 @@ Partial Class MyMessageBox
         Me.Controls.Add(Me.Button1)
         Me.Controls.Add(Me.Label1)
         Me.Name = "MyMessageBox"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.TopMost = True
         Me.GroupBox1.ResumeLayout(False)
         Me.GroupBox2.ResumeLayout(False)

@@ -7,13 +7,30 @@ Imports Xunit
 
 Public Class JobTests
 
-    Private Shared Function Started(ByVal device As Device) As Device
+    ' Sets WaitTime, starts Tpwr and waits until its watch loop runs.
+    Private Shared Sub Start(ByVal device As Device, ByVal waitTime As Integer)
+        device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", waitTime)
         device.Start()
         Assert.True(device.WaitFor("SetWindowLong"), "Form1 did not load")
         ' Timer1 enters the watch loop half a second after Form1 loads.
         Thread.Sleep(1000)
-        Return device
+    End Sub
+
+    Private Shared Sub SetBacklight(ByVal device As Device, ByVal dimenable As Integer, ByVal dimtimeout As Integer)
+        device.SetValue("LocalMachine", "software\norvora\backlight", "dimenable", dimenable)
+        device.SetValue("LocalMachine", "software\norvora\backlight", "dimtimeout", dimtimeout)
+        device.SetValue("LocalMachine", "software\norvora\backlight", "dimlevel", 3)
+        device.SetValue("LocalMachine", "software\norvora\backlight", "batterybacklightlevel", 8)
+    End Sub
+
+    Private Shared Function Level(ByVal device As Device) As String
+        Return device.GetValue("CurrentUser", "controlpanel\backlight", "batterybacklightlevel")
     End Function
+
+    Private Shared Sub AssertRestarted(ByVal device As Device)
+        Assert.True(device.WaitFor("SetWindowLong", 2), "Tpwr did not start again")
+        Assert.True(device.Process.WaitForExit(5000), "the first Tpwr did not exit")
+    End Sub
 
     <Fact>
     Public Sub HelperCheckEndsTheProgramWhenWifiExeIsMissing()
@@ -34,12 +51,12 @@ Public Class JobTests
     <Fact>
     Public Sub StartRunsWifiHighShowsForm1AndEntersTheWatchLoop()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 5)
-            Started(device)
+            Start(device, 5)
             ' NoTaskbarName: the captured window's extended style gains WS_EX_NOANIMATION.
             Assert.Equal(1, device.Count("SetWindowLong 0 -20 0x4000000"))
             Assert.True(device.WaitFor("wifi.exe 0 0"))
-            Assert.NotNull(Device.Window("^Tpwr$"))
+            ' Mono names a label's window by its text.
+            Assert.NotNull(Device.Window("^started$"))
             Device.Press("F12")
             Assert.True(Device.Until(Function() Device.Window("REBOOT") IsNot Nothing, 10), "F12 was not noticed")
             Assert.Equal(1, device.Count("wifi.exe 0 0"))
@@ -49,10 +66,8 @@ Public Class JobTests
     <Fact>
     Public Sub WaitTimeZeroTurnsSwitchingOffWhileHighRepeatsEvery12Seconds()
         Using off As New Device, high As New Device
-            off.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 0)
-            high.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 60)
-            Started(off)
-            Started(high)
+            Start(off, 0)
+            Start(high, 60)
             Thread.Sleep(13000)
             Assert.Equal(0, off.Count("wifi.exe"))
             Assert.Equal(2, high.Count("wifi.exe 0 0"))
@@ -62,8 +77,7 @@ Public Class JobTests
     <Fact>
     Public Sub IdleWifiGoesLowAndASentByteBringsItHigh()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 2)
-            Started(device)
+            Start(device, 2)
             Assert.True(device.WaitFor("wifi.exe 1 4", 1, 8))
             device.Send()
             Assert.True(device.WaitFor("wifi.exe 0 0", 2, 2))
@@ -73,8 +87,7 @@ Public Class JobTests
     <Fact>
     Public Sub TrafficInEachWindowKeepsWifiHigh()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 2)
-            Started(device)
+            Start(device, 2)
             For i As Integer = 1 To 10
                 device.Send()
                 Thread.Sleep(500)
@@ -87,8 +100,7 @@ Public Class JobTests
     <Fact>
     Public Sub TapInPowerSaveRunsWifiHighAndRestartsTheIdleCountdown()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 2)
-            Started(device)
+            Start(device, 2)
             Assert.True(device.WaitFor("wifi.exe 1 4", 1, 8))
             Assert.Equal("1", device.GetValue("LocalMachine", "Comm\GSPI86861\Parms", "PowerMode"))
             Device.Tap()
@@ -100,60 +112,46 @@ Public Class JobTests
     <Fact>
     Public Sub BacklightDimsAfterTimeoutAndATapPutsItBack()
         Using dimming As New Device, steady As New Device
-            For Each device As Device In {dimming, steady}
-                device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 0)
-                device.SetValue("LocalMachine", "software\norvora\backlight", "dimtimeout", 4)
-                device.SetValue("LocalMachine", "software\norvora\backlight", "dimlevel", 3)
-                device.SetValue("LocalMachine", "software\norvora\backlight", "batterybacklightlevel", 8)
-            Next
-            dimming.SetValue("LocalMachine", "software\norvora\backlight", "dimenable", 1)
-            steady.SetValue("LocalMachine", "software\norvora\backlight", "dimenable", 0)
-            Started(dimming)
-            Started(steady)
-            Dim level As Func(Of Device, String) = Function(d) d.GetValue("CurrentUser", "controlpanel\backlight", "batterybacklightlevel")
-            Assert.Equal("8", level(dimming))
-            Assert.True(Device.Until(Function() level(dimming) = "3", 5), "not dimmed")
+            SetBacklight(dimming, 1, 4)
+            SetBacklight(steady, 0, 4)
+            Start(dimming, 0)
+            Start(steady, 0)
+            Assert.Equal("8", Level(dimming))
+            Assert.True(Device.Until(Function() Level(dimming) = "3", 5), "not dimmed")
             Device.Tap()
-            Assert.True(Device.Until(Function() level(dimming) = "8", 2), "a tap did not put it back")
-            Assert.Null(level(steady))
+            Assert.True(Device.Until(Function() Level(dimming) = "8", 2), "a tap did not put it back")
+            Assert.Null(Level(steady))
         End Using
     End Sub
 
     <Fact>
     Public Sub BatterySuspendPutsTheLevelBackSleepsAndTheWakeRestartsTpwr()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 0)
-            device.SetValue("LocalMachine", "software\norvora\backlight", "dimenable", 1)
-            device.SetValue("LocalMachine", "software\norvora\backlight", "dimtimeout", 7)
-            device.SetValue("LocalMachine", "software\norvora\backlight", "dimlevel", 3)
-            device.SetValue("LocalMachine", "software\norvora\backlight", "batterybacklightlevel", 8)
+            ' Dimmed at 56 s, so only the suspend at 60 s puts the level back.
+            SetBacklight(device, 1, 7)
             device.SetValue("LocalMachine", "software\norvora\backlight", "battsuspend", 1)
-            Started(device)
+            Start(device, 0)
             Assert.True(device.WaitFor("the device sleeps", 1, 70))
-            Assert.Equal("8", device.GetValue("CurrentUser", "controlpanel\backlight", "batterybacklightlevel"))
-            Assert.True(device.WaitFor("SetWindowLong", 2), "Tpwr did not start again")
-            Assert.True(device.Process.WaitForExit(5000), "the first Tpwr did not exit")
+            Assert.Equal("8", Level(device))
+            AssertRestarted(device)
         End Using
     End Sub
 
     <Fact>
     Public Sub AnExceptionInTheWatchLoopRestartsTpwr()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 0)
             ' Without the TcpIp key, the reboot prompt throws as it loads.
             Directory.Delete(device.KeyFolder("LocalMachine", "Comm\GSPI86861\Parms\TcpIp"), True)
-            Started(device)
+            Start(device, 0)
             Device.Press("F12")
-            Assert.True(device.WaitFor("SetWindowLong", 2), "Tpwr did not start again")
-            Assert.True(device.Process.WaitForExit(5000), "the first Tpwr did not exit")
+            AssertRestarted(device)
         End Using
     End Sub
 
     <Fact>
     Public Sub CloseEndsTheProgram()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 30)
-            Started(device)
+            Start(device, 30)
             Device.Click(Device.Window("^Tpwr$"), 16, 18)
             Assert.True(device.Process.WaitForExit(5000), "Tpwr did not exit")
             Assert.Equal(1, device.Count("wifi.exe"))
@@ -163,8 +161,8 @@ Public Class JobTests
     <Fact>
     Public Sub RebootPromptRebootsOnYesOnly()
         Using device As New Device
-            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 0)
-            Started(device)
+            Start(device, 0)
+            ' No, then Yes, clicked where the buttons stand in the prompt.
             For Each answer As Integer In {170, 60}
                 Device.Press("F12")
                 Assert.True(Device.Until(Function() Device.Window("REBOOT") IsNot Nothing, 10), "no prompt")

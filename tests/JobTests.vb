@@ -7,9 +7,9 @@ Imports Xunit
 
 Public Class JobTests
 
-    ' Sets WaitTime, starts Tpwr and waits until its watch loop runs.
-    Private Shared Sub Start(ByVal device As Device, ByVal waitTime As Integer)
-        device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", waitTime)
+    ' Sets WaitTime (Nothing leaves its key out), starts Tpwr and waits until its watch loop runs.
+    Private Shared Sub Start(ByVal device As Device, ByVal waitTime As Integer?)
+        If waitTime.HasValue Then device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", waitTime.Value)
         device.Start()
         Assert.True(device.WaitFor("SetWindowLong"), "Form1 did not load")
         ' Timer1 enters the watch loop half a second after Form1 loads.
@@ -64,13 +64,17 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub WaitTimeZeroTurnsSwitchingOffWhileHighRepeatsEvery12Seconds()
-        Using off As New Device, high As New Device
+    Public Sub WaitTimeZeroTurnsSwitchingOffAMissingKeyGives10SecondsWhileHighRepeatsEvery12()
+        Using off As New Device, high As New Device, unset As New Device
             Start(off, 0)
             Start(high, 60)
+            Start(unset, Nothing)
             Thread.Sleep(13000)
             Assert.Equal(0, off.Count("wifi.exe"))
             Assert.Equal(2, high.Count("wifi.exe 0 0"))
+            ' The first window also counts the traffic that brought the interface up, so low comes after two.
+            Assert.Equal(0, unset.Count("wifi.exe 1 4"))
+            Assert.True(unset.WaitFor("wifi.exe 1 4", 1, 10))
         End Using
     End Sub
 

@@ -28,6 +28,7 @@ Public Class JobTests
     End Function
 
     Private Shared Sub AssertRestarted(ByVal device As Device)
+        Assert.True(Device.Until(Function() Device.Window("^RESTART$") IsNot Nothing, 70), "no RESTART")
         Assert.True(device.WaitFor("SetWindowLong", 2), "Tpwr did not start again")
         Assert.True(device.Process.WaitForExit(5000), "the first Tpwr did not exit")
     End Sub
@@ -148,6 +149,18 @@ Public Class JobTests
             Directory.Delete(device.KeyFolder("LocalMachine", "Comm\GSPI86861\Parms\TcpIp"), True)
             Start(device, 0)
             Device.Press("F12")
+            AssertRestarted(device)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheRestartButtonRestartsTpwr()
+        Using device As New Device
+            Start(device, 0)
+            ' Form1 is sized 0 by 0, so it is widened to bring the button into view.
+            Device.Run("xdotool", "search --onlyvisible --name ^Tpwr$ windowsize 200 150")
+            Thread.Sleep(500)
+            Device.Click(Device.Window("^Tpwr$"), 139, 31)
             AssertRestarted(device)
         End Using
     End Sub

@@ -39,21 +39,28 @@ intptr_t GetCapture(void)
 static struct { intptr_t window; int index; int value; } longs[64];
 static int longCount;
 
-int GetWindowLong(intptr_t window, int index)
+/* The slot of a window's value at an index, or longCount when it has none. */
+static int slot(intptr_t window, int index)
 {
-    for (int i = 0; i < longCount; i++)
-        if (longs[i].window == window && longs[i].index == index)
-            return longs[i].value;
-    return 0;
-}
-
-int SetWindowLong(intptr_t window, int index, int value)
-{
-    int i, previous = GetWindowLong(window, index);
+    int i;
 
     for (i = 0; i < longCount; i++)
         if (longs[i].window == window && longs[i].index == index)
             break;
+    return i;
+}
+
+int GetWindowLong(intptr_t window, int index)
+{
+    int i = slot(window, index);
+
+    return i < longCount ? longs[i].value : 0;
+}
+
+int SetWindowLong(intptr_t window, int index, int value)
+{
+    int i = slot(window, index), previous = i < longCount ? longs[i].value : 0;
+
     if (i == 64)
         return previous;
     if (i == longCount)

@@ -227,8 +227,8 @@ Module Module1
                         BytesRcvd = GetRcvd()
                     End If
                 End If
-                ' Only a return of exactly -1 opens the prompt.
-                If GetAsyncKeyState(123) = -1 Then
+                ' The high bit of the key state is set while the key is down.
+                If (GetAsyncKeyState(123) And &H8000) <> 0 Then
                     Dim b As String = Tpwr.MessageBoxExample.MyMessageBox.ShowBox("Do you want to reboot?", "REBOOT   " & revision)
                     ' Nothing means the box was dismissed. Only "1" reboots.
                     If Not b = Nothing Then
@@ -272,8 +272,9 @@ Module Module1
         If pd = 0 Then
             Dim ts As Long = GetSent()
             Dim tr As Long = GetRcvd()
-            ' A failed read skips the comparison.
+            ' A failed read skips the comparison and starts a new window.
             If ts = -1 Or tr = -1 Then
+                pd = WaitTime
                 Exit Sub
             End If
             Dim thisdelta As Long = ts - BytesSent
@@ -296,6 +297,7 @@ Module Module1
     Private Sub KeepAliveTimerHandler4(ByVal state As Object)
         If powermode <> "high" Then Exit Sub
         Dim sProcess As Process = System.Diagnostics.Process.Start(program, "0 0")
+        sProcess.Dispose()
     End Sub
 
     ''' <summary>
@@ -350,13 +352,14 @@ Module Module1
 
 
     Public Sub TimersOff()
-        KeepAliveTimer1 = New System.Threading.Timer(KeepAliveDelegate1, Nothing, System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
-        KeepAliveTimer2 = New System.Threading.Timer(KeepAliveDelegate2, Nothing, System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
-        KeepAliveTimer3 = New System.Threading.Timer(KeepAliveDelegate3, Nothing, System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
-        KeepAliveTimer5 = New System.Threading.Timer(KeepAliveDelegate5, Nothing, System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
+        KeepAliveTimer1.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
+        KeepAliveTimer2.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
+        KeepAliveTimer3.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
+        KeepAliveTimer5.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
         KeepAliveTimer1.Dispose()
         KeepAliveTimer2.Dispose()
         KeepAliveTimer3.Dispose()
+        KeepAliveTimer4.Dispose()
         KeepAliveTimer5.Dispose()
         Form1.Timer1.Dispose()
     End Sub

@@ -107,7 +107,8 @@ Public Class JobTests
         Using device As New Device
             Start(device, 2)
             Assert.True(device.WaitFor("wifi.exe 1 4", 1, 8))
-            Assert.Equal("1", device.GetValue("LocalMachine", "Comm\GSPI86861\Parms", "PowerMode"))
+            ' wifi.exe prints before it records the mode.
+            Assert.True(Device.Until(Function() device.GetValue("LocalMachine", "Comm\GSPI86861\Parms", "PowerMode") = "1", 5), "PowerMode is not 1")
             Device.Tap()
             Assert.True(device.WaitFor("wifi.exe 0 0", 2, 3))
             Assert.True(device.WaitFor("wifi.exe 1 4", 2, 8))
@@ -147,9 +148,20 @@ Public Class JobTests
         Using device As New Device
             ' Without the TcpIp key, the reboot prompt throws as it loads.
             Directory.Delete(device.KeyFolder("LocalMachine", "Comm\GSPI86861\Parms\TcpIp"), True)
-            Start(device, 0)
+            Start(device, 2)
+            Assert.True(device.WaitFor("wifi.exe 1 4", 1, 8))
+            ' The Tpwr that starts again switches nothing, so any later switch is the first one's.
+            device.SetValue("LocalMachine", "software\norvora\wifi", "WaitTime", 0)
             Device.Press("F12")
-            AssertRestarted(device)
+            Assert.True(Device.Until(Function() Device.Window("^RESTART$") IsNot Nothing, 10), "no RESTART")
+            ' Traffic while the first Tpwr waits to restart: its stopped timers must not switch.
+            For i As Integer = 1 To 3
+                device.Send()
+                Thread.Sleep(150)
+            Next
+            Assert.True(device.WaitFor("SetWindowLong", 2), "Tpwr did not start again")
+            Assert.True(device.Process.WaitForExit(5000), "the first Tpwr did not exit")
+            Assert.Equal(1, device.Count("wifi.exe 0 0"))
         End Using
     End Sub
 
@@ -157,6 +169,10 @@ Public Class JobTests
     Public Sub TheRestartButtonRestartsTpwr()
         Using device As New Device
             Start(device, 0)
+            ' A reboot prompt answered No first must leave Form1's buttons working.
+            Device.Press("F12")
+            Assert.True(Device.Until(Function() Device.Window("REBOOT") IsNot Nothing, 10), "no prompt")
+            Device.Click(Device.Window("REBOOT"), 170, 75)
             ' Form1 is sized 0 by 0, so it is widened to bring the button into view.
             Device.Run("xdotool", "search --onlyvisible --name ^Tpwr$ windowsize 200 150")
             Thread.Sleep(500)

@@ -100,7 +100,7 @@ Public Class MyMessageBox
         ' Cleared so a choice from an earlier box is not returned.
         Button_id = Nothing
 
-        ' Blocks until a button handler disposes the form.
+        ' Blocks until a button handler closes the form.
         newMessageBox.ShowDialog()
         Return Button_id
     End Function
@@ -136,10 +136,11 @@ Public Class MyMessageBox
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' The timer is stopped and disposed before the form so no tick reaches a disposed form.
-        ' Button_id is set before Dispose ends ShowDialog.
+        ' Button_id is set before Close ends ShowDialog.
         newMessageBox.msgTimer.Enabled = False
         newMessageBox.msgTimer.Dispose()
         Button_id = "1"
+        newMessageBox.Close()
         newMessageBox.Dispose()
     End Sub
 
@@ -147,6 +148,7 @@ Public Class MyMessageBox
         newMessageBox.msgTimer.Enabled = False
         newMessageBox.msgTimer.Dispose()
         Button_id = "2"
+        newMessageBox.Close()
         newMessageBox.Dispose()
     End Sub
 

@@ -8,7 +8,9 @@
 
 static Display *display;
 
-/* -1 while the key is down, else 0. Virtual key 1 is pointer button 1; 112-135 are F1-F24. */
+/* While the key is down, the device's 16-bit state has its high bit set (0x8000, sign-extended
+   as a SHORT returns), else 0. Virtual key 1 is pointer button 1; 112-135 are F1-F24. */
+#define DOWN ((short)0x8000)
 int GetAsyncKeyState(int vKey)
 {
     Window root, child;
@@ -21,13 +23,13 @@ int GetAsyncKeyState(int vKey)
         return 0;
     if (vKey == 1) {
         XQueryPointer(display, DefaultRootWindow(display), &root, &child, &rootX, &rootY, &x, &y, &mask);
-        return (mask & Button1Mask) ? -1 : 0;
+        return (mask & Button1Mask) ? DOWN : 0;
     }
     if (vKey < 112 || vKey > 135)
         return 0;
     code = XKeysymToKeycode(display, XK_F1 + (vKey - 112));
     XQueryKeymap(display, keys);
-    return (code && (keys[code / 8] & (1 << (code % 8)))) ? -1 : 0;
+    return (code && (keys[code / 8] & (1 << (code % 8)))) ? DOWN : 0;
 }
 
 /* There is no window manager to hold the capture. */

@@ -100,7 +100,7 @@ Module Module1
         ' Without wifi.exe, Main returns before any timer or form starts. Mid drops the last 9
         ' characters, so "\windows\wifi.exe" (17) shows "\windows".
         If File.Exists(program) = False Then
-            MsgBox("The file wifi.exe is missing" & Chr(13) & Chr(10) & "It should be in " & Mid(program, 1, program.Length - 9), MsgBoxStyle.Critical)
+            MsgBox("The file wifi.exe is missing" & vbCrLf & "It should be in " & Mid(program, 1, program.Length - 9), MsgBoxStyle.Critical)
             Exit Sub
         End If
 
@@ -164,7 +164,7 @@ Module Module1
             ' Seconds to milliseconds, so 30 gives 30000 ms between dims.
             KeepAliveTimer2.Change(DimTimeout * 1000, DimTimeout * 1000)
         Else
-            KeepAliveTimer2.Change(-1, -1)
+            KeepAliveTimer2.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
         End If
 
         If battsuspend <> 0 Then
@@ -195,9 +195,9 @@ Module Module1
             Dim charging As Integer
             Dim button As Integer = 0
             While LoopFlag
-                ' Any activity on virtual key 1 counts as user input and re-arms the dim, suspend
-                ' and idle countdowns.
-                If GetAsyncKeyState(1) = 0 Then
+                ' Any activity on the left button, a tap, counts as user input and re-arms the dim,
+                ' suspend and idle countdowns.
+                If GetAsyncKeyState(Keys.LButton) = 0 Then
                     Thread.Sleep(100)
                 Else
                     If battsuspend <> 0 Then
@@ -228,7 +228,7 @@ Module Module1
                     End If
                 End If
                 ' The high bit of the key state is set while the key is down.
-                If (GetAsyncKeyState(123) And &H8000) <> 0 Then
+                If (GetAsyncKeyState(Keys.F12) And &H8000) <> 0 Then
                     Dim b As String = Tpwr.MessageBoxExample.MyMessageBox.ShowBox("Do you want to reboot?", "REBOOT   " & revision)
                     ' Nothing means the box was dismissed. Only "1" reboots.
                     If Not b = Nothing Then

@@ -139,7 +139,7 @@ Module Module1
         ' Starts in high mode, so handler 1 stays idle until handler 5 first drops to low.
         If WaitTime <> 0 Then
             powermode = "high"
-            Dim sProcess As Process = System.Diagnostics.Process.Start(program, "0 0")
+            System.Diagnostics.Process.Start(program, "0 0")
         End If
 
         KeepAliveDelegate1 = New TimerCallback(AddressOf KeepAliveTimerHandler1)
@@ -193,7 +193,6 @@ Module Module1
     Sub Startup()
         Try
             Dim charging As Integer
-            Dim button As Integer = 0
             While LoopFlag
                 ' Any activity on the left button, a tap, counts as user input and re-arms the dim,
                 ' suspend and idle countdowns.
@@ -217,7 +216,7 @@ Module Module1
                         regKey.Close()
                         If charging <> 0 Then
                             powermode = "high"
-                            Dim sProcess As Process = System.Diagnostics.Process.Start(program, "0 0")
+                            System.Diagnostics.Process.Start(program, "0 0")
                             EError = 0
                         End If
                         ' Resetting the traffic baselines makes the next idle check measure only
@@ -259,7 +258,7 @@ Module Module1
         If thisdelta <> 0 Then
             If WaitTime <> 0 Then
                 powermode = "high"
-                Dim sProcess As Process = System.Diagnostics.Process.Start(program, "0 0")
+                System.Diagnostics.Process.Start(program, "0 0")
                 pd = WaitTime
             End If
         End If
@@ -288,7 +287,7 @@ Module Module1
             Else
                 If WaitTime <> 0 Then
                     powermode = "low"
-                    Dim sProcess As Process = System.Diagnostics.Process.Start(program, "1 4")
+                    System.Diagnostics.Process.Start(program, "1 4")
                 End If
             End If
         End If

@@ -69,7 +69,6 @@ Public Class MyMessageBox
         newMessageBox = New MyMessageBox()
 
         Dim ScreenWidth As Integer = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width
-        Dim ScreenHeight As Integer = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height
         ' A 272-pixel-wide screen gets one tall column with the groups stacked. Any other width
         ' puts signal and connection beside the battery group.
         If ScreenWidth = 272 Then
@@ -125,13 +124,10 @@ Public Class MyMessageBox
     End Sub
 
     Private Sub GetBatteryTime()
-        Dim TimeSpan As TimeSpan
         BatteryGetLifeTimeInfo(time, pcmsUsage, pcmsPreviousUsage)
         ' 5400000 ms gives "01:30:00", shown as "01:30". From one day up, ToString leads with
         ' days, so "1.02:00:00" shows "1.02:".
-        TimeSpan = New TimeSpan(0, 0, 0, 0, pcmsUsage)
-
-        Label5.Text = "On Battery - " & Mid(TimeSpan.ToString(), 1, 5)
+        Label5.Text = "On Battery - " & Mid(New TimeSpan(0, 0, 0, 0, pcmsUsage).ToString(), 1, 5)
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
@@ -185,7 +181,6 @@ Public Class MyMessageBox
     Sub GetConnected()
         Dim ap As AccessPoint
         ap = Nothing
-        Dim strength
         Dim channel As Integer
         Dim SSID As String
 

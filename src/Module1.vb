@@ -192,7 +192,7 @@ Module Module1
    
     Sub Startup()
         Try
-            Dim charging As Integer
+            Dim wifiPowerMode As Integer
             While LoopFlag
                 ' Any activity on the left button, a tap, counts as user input and re-arms the dim,
                 ' suspend and idle countdowns.
@@ -212,9 +212,9 @@ Module Module1
                         ' A nonzero PowerMode in the adapter parameters forces a fresh high-power
                         ' command.
                         regKey = Registry.LocalMachine.OpenSubKey("Comm\GSPI86861\Parms")
-                        charging = regKey.GetValue("PowerMode")
+                        wifiPowerMode = regKey.GetValue("PowerMode")
                         regKey.Close()
-                        If charging <> 0 Then
+                        If wifiPowerMode <> 0 Then
                             powermode = "high"
                             System.Diagnostics.Process.Start(program, "0 0")
                             EError = 0
@@ -228,10 +228,10 @@ Module Module1
                 End If
                 ' The high bit of the key state is set while the key is down.
                 If (GetAsyncKeyState(Keys.F12) And &H8000) <> 0 Then
-                    Dim b As String = Tpwr.MessageBoxExample.MyMessageBox.ShowBox("Do you want to reboot?", "REBOOT   " & revision)
+                    Dim answer As String = Tpwr.MessageBoxExample.MyMessageBox.ShowBox("Do you want to reboot?", "REBOOT   " & revision)
                     ' Nothing means the box was dismissed. Only "1" reboots.
-                    If Not b = Nothing Then
-                        If b.Equals("1") Then
+                    If Not answer = Nothing Then
+                        If answer.Equals("1") Then
                             ReBootCE()
                         End If
                     End If

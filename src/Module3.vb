@@ -4,9 +4,9 @@ Module Module3
 
     Private Declare Function SetWindowPos Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal hWndInsertAfter As Integer, ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal uFlags As Integer) As Boolean
 
-    Declare Sub SetWindowLong Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal GetWindowLongParam As Integer, ByVal nValue As Integer)
+    Declare Sub SetWindowLong Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal nIndex As Integer, ByVal nValue As Integer)
 
-    Declare Function GetWindowLong Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal nItem As Integer) As Integer
+    Declare Function GetWindowLong Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal nIndex As Integer) As Integer
 
     Private Declare Function GetCapture Lib "coredll.dll" Alias "GetCapture" () As IntPtr
 

@@ -29,7 +29,7 @@ Public Class MyMessageBox
     ''' GetBatteryTime treats pcmsusage as milliseconds.
     ''' </summary>
     <DllImport("CoreDll.dll", EntryPoint:="BatteryGetLifeTimeInfo", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Public Shared Function BatteryGetLifeTimeInfo(ByRef lpSystemTime As SYSTEMTIME, ByRef pcmsusage As Int32, ByRef pcmoreviuosusage As Int32) As Int32
+    Public Shared Function BatteryGetLifeTimeInfo(ByRef lpSystemTime As SYSTEMTIME, ByRef pcmsusage As Int32, ByRef pcmsPreviousUsage As Int32) As Int32
     End Function
 
 
